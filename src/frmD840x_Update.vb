@@ -365,7 +365,7 @@ Public Class frmD840x_Update
 
                     End SyncLock
                 Else
-                    Threading.Thread.Sleep(100)
+                    Threading.Monitor.Wait(lock_recv, 100)
                 End If
             End SyncLock
 
@@ -1114,7 +1114,7 @@ Public Class frmD840x_Update
 
             Next
 
-            If file_id = s_file_id Then
+            If file_id = Mid(s_file_id, 1, len_file_id) Then
                 If D(i) = Asc("Y") Then
                     i = i + 1
 

@@ -35,7 +35,8 @@ Public Module modIni
         If fWrite Then
             Call WritePrivateProfileString(s_section, s_key, s_value, get_ini_file_path)
         Else
-            Call GetPrivateProfileString(s_section, s_key, s_default, s_value, 100, get_ini_file_path)
+            Dim buf As New String(" "c, 100)
+            s_value = Left(buf, GetPrivateProfileString(s_section, s_key, s_default, buf, 100, get_ini_file_path))
         End If
     End Sub
 

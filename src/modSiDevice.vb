@@ -12,7 +12,7 @@ Module modSiDevice
     Private g_si_dll_version_string As String = "?"
     Public g_read_locks As Boolean = False
 
-    Private buf4(36) As Byte
+    Private buf4(39) As Byte
 
     ''' <summary>
     ''' Sets g_si_device_connected and cNumDevices. The product string is read once, from the
@@ -42,7 +42,7 @@ Module modSiDevice
                         g_si_device_connected = True
                     End If
                     i += 1
-                Loop While i <= 35
+                Loop While i <= 38
             Next
         End If
     End Sub
