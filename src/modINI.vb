@@ -35,8 +35,9 @@ Public Module modIni
         If fWrite Then
             Call WritePrivateProfileString(s_section, s_key, s_value, get_ini_file_path)
         Else
-            Dim buf As New String(" "c, 100)
-            s_value = Left(buf, GetPrivateProfileString(s_section, s_key, s_default, buf, 100, get_ini_file_path))
+            Dim buf As String = Space(100)
+            Dim n As Long = GetPrivateProfileString(s_section, s_key, s_default, buf, 100, get_ini_file_path)
+            s_value = Left(buf, n)
         End If
     End Sub
 

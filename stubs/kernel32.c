@@ -61,7 +61,7 @@ static const char *find_key(const char *text, const char *section, const char *k
             if (in_section) *sec_end = next;
         } else if (in_section) {
             const char *eq = memchr(p, '=', end - p);
-            if (p < end) *sec_end = next;
+            if (p < end && *p != '\r') *sec_end = next;
             if (eq && same_name(p, eq, key)) {
                 *value = skip_blank(eq + 1, end);
                 *value_end = end;
@@ -107,7 +107,7 @@ int64_t WritePrivateProfileStringA(const char *lpApplicationName, const char *lp
     if (line) {
         /* replaces the key's line, keeping its own line end */
         cut = line;
-        resume = value_end;
+        for (resume = value_end; *resume == ' ' || *resume == '\t'; resume++) {}
         snprintf(insert, room, "%s=%s", lpKeyName, lpString);
     } else if (sec_end) {
         /* adds the key after the section's last line */

@@ -89,9 +89,11 @@ Public Module Harness
         Return text
     End Function
 
-    ''' <summary>A private field of the form, read on its thread.</summary>
-    Public Function Field(name As String) As Object
-        Return Ui(Function() GetType(frmD840x_Update).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static).GetValue(Main))
+    ''' <summary>A private field of the main window, read on its thread, or of another form.</summary>
+    Public Function Field(name As String, Optional form As frmD840x_Update = Nothing) As Object
+        Dim fi = GetType(frmD840x_Update).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static)
+        If form IsNot Nothing Then Return fi.GetValue(form)
+        Return Ui(Function() fi.GetValue(Main))
     End Function
 
     ''' <summary>A file in the layout open_file_xhy reads: id, "Y", length, info, image, check bytes.</summary>

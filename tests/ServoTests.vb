@@ -42,8 +42,14 @@ Public Class ServoTests
         WaitFor("the checked ID", Function() Main.text_checked_bootloader_id.Text <> "?" AndAlso Not Main.lbl_rom_app_not_checked.Visible)
     End Sub
 
-    Private Sub WaitResult(start As String, Optional seconds As Integer = 20)
-        WaitFor(start, Function() Main.text_result.Text.StartsWith(start), seconds)
+    ''' <summary>Clicks a button whose end shows in the result box.</summary>
+    Private Sub Run(b As Button)
+        Ui(Sub() Main.text_result.Text = "")
+        Click(b)
+    End Sub
+
+    Private Sub WaitResult(start As String)
+        WaitFor(start, Function() Main.text_result.Text.StartsWith(start))
     End Sub
 
     Private Shared Function Filled(b As Byte) As Byte()
@@ -125,7 +131,7 @@ Public Class ServoTests
         Flash = Filled(0)
         EnterAndCheck()
         LoadImage(Pattern(3000, 5))
-        Click(Main.btn_erase)
+        Run(Main.btn_erase)
         WaitResult("Erase Done")
         AssertRange(&HFF, 0, 3072)
         AssertRange(0, 3072, 65536 - 3072)
@@ -139,7 +145,7 @@ Public Class ServoTests
         For Each c In {New With {.id = "2", .size = 29696}, New With {.id = "65550", .size = 32768}}
             Flash = Filled(0)
             Ui(Sub() Main.text_target_bootloader_id.Text = c.id)
-            Click(Main.btn_erase_all)
+            Run(Main.btn_erase_all)
             Assert.Contains("Erase All", Answer("Yes"))
             WaitResult("Erase All Done")
             AssertRange(&HFF, 0, c.size)
@@ -148,7 +154,7 @@ Public Class ServoTests
 
         Flash = Filled(0)
         Ui(Sub() Main.text_target_bootloader_id.Text = "7")
-        Click(Main.btn_erase_all)
+        Run(Main.btn_erase_all)
         Assert.Contains("Support List", Answer())
         AssertRange(0, 0, 65536)
     End Sub
@@ -159,7 +165,7 @@ Public Class ServoTests
         EnterAndCheck()
         Dim image = Pattern(3000, 9)
         LoadImage(image)
-        Click(Main.btn_download)
+        Run(Main.btn_download)
         WaitResult("Total ")
         Assert.Matches("^Total [0-9.]+ \(erase:[0-9.]+, send:[0-9.]+\)$", Ui(Function() Main.text_result.Text))
         Assert.Equal(image, Flash.Take(3000).ToArray())
@@ -178,7 +184,7 @@ Public Class ServoTests
                Main.chk_auto_erase.Checked = False
                Main.text_download_delay.Text = "40"
            End Sub)
-        Click(Main.btn_download)
+        Run(Main.btn_download)
         WaitResult("Send in ")
         WaitFor("the automatic Check", Function() Main.lbl_rom_app_ok.Visible AndAlso Main.lbl_rom_app_matched.Visible)
         Assert.Equal(image, Flash.Take(2100).ToArray())
@@ -191,7 +197,7 @@ Public Class ServoTests
         Dim image = Pattern(5000, 13)
         LoadImage(image)
         Ui(Sub() Main.chk_auto_erase.Checked = False)
-        Click(Main.btn_download)
+        Run(Main.btn_download)
         Click(Main.btnStop)
         WaitResult("Send in ")
         Assert.Equal(image.Take(1024), Flash.Take(1024))
@@ -207,7 +213,7 @@ Public Class ServoTests
         ' the servo in its application takes no erase
         Flash = Filled(0)
         Ui(Sub() Main.chk_verify.Checked = False)
-        Click(Main.btn_erase)
+        Run(Main.btn_erase)
         WaitResult("Erase Done")
         AssertRange(0, 0, 65536)
     End Sub
@@ -221,7 +227,7 @@ Public Class ServoTests
         Ui(Sub() Main.chk_send_entersign.Checked = True)
         Threading.Thread.Sleep(500)
         Ui(Sub() Main.chk_send_entersign.Checked = False)
-        Click(Main.btn_erase)
+        Run(Main.btn_erase)
         WaitResult("Erase Done")
         AssertRange(&HFF, 0, 1024)
     End Sub
