@@ -83,13 +83,13 @@ Public Class ServoTests
     <Fact>
     Public Sub Verify_ShowsTheOneTargetControls_AndNeedsTheCheckedId()
         EnterAndCheck()
-        Assert.True(Ui(Function() Main.btn_connect_bootloader.Visible AndAlso Main.btn_stop_enter_bootloader.Visible AndAlso Main.btn_product_id.Visible AndAlso Not Main.chk_send_entersign.Visible))
+        WaitFor("the one-target controls", Function() Main.btn_connect_bootloader.Visible AndAlso Main.btn_stop_enter_bootloader.Visible AndAlso Main.btn_product_id.Visible AndAlso Not Main.chk_send_entersign.Visible AndAlso Main.lbl_rom_app_info.Visible)
         LoadImage(Pattern(100, 1))
         WaitFor("Erase and Download", Function() Main.btn_erase.CanSelect AndAlso Main.btn_download.CanSelect)
         Ui(Sub() Main.text_target_bootloader_id.Text = "65550")
         WaitFor("BOOT ID NOT MATCHED", Function() Main.lbl_bootloader_id_not_matched.Visible AndAlso Not Main.btn_erase.Enabled AndAlso Not Main.btn_download.Enabled)
         Ui(Sub() Main.chk_verify.Checked = False)
-        WaitFor("the multi-target controls", Function() Main.chk_send_entersign.Visible AndAlso Not Main.btn_product_id.Visible AndAlso Not Main.lbl_bootloader_id_not_matched.Visible)
+        WaitFor("the multi-target controls", Function() Main.chk_send_entersign.Visible AndAlso Not Main.btn_product_id.Visible AndAlso Not Main.lbl_bootloader_id_not_matched.Visible AndAlso Not Main.lbl_rom_app_info.Visible)
     End Sub
 
     <Fact>
