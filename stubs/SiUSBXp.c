@@ -42,6 +42,7 @@ static unsigned char rx[RX_SIZE];          /* the bridge's receive queue */
 static int rx_head, rx_count;
 static int in_bootloader;
 static unsigned char cmd[7 + FLASH_SIZE];  /* the command being received */
+static unsigned char flash[FLASH_SIZE];    /* as last read from its file */
 static int cmd_len;
 
 static double now_us(void)
@@ -84,7 +85,7 @@ static const char *flash_path(void)
     return path;
 }
 
-static void load_flash(unsigned char *flash)
+static void load_flash(void)
 {
     memset(flash, 0xFF, FLASH_SIZE);
     FILE *f = fopen(flash_path(), "rb");
@@ -94,7 +95,7 @@ static void load_flash(unsigned char *flash)
     }
 }
 
-static void save_flash(const unsigned char *flash)
+static void save_flash(void)
 {
     FILE *f = fopen(flash_path(), "wb");
     if (f) {
@@ -106,24 +107,22 @@ static void save_flash(const unsigned char *flash)
 /* Erases (data NULL) or writes a range of the flash; returns the 1024-byte blocks touched. */
 static int program_flash(int offset, int length, const unsigned char *data)
 {
-    static unsigned char flash[FLASH_SIZE];
-    load_flash(flash);
+    load_flash();
     if (offset + length > FLASH_SIZE) length = FLASH_SIZE - offset;
     if (data) memcpy(flash + offset, data, length);
     else memset(flash + offset, 0xFF, length);
-    save_flash(flash);
+    save_flash();
     return (length + 1023) / 1024;
 }
 
 static void product_info(double cmd_end)
 {
-    static unsigned char flash[FLASH_SIZE];
     unsigned char frame[25];
     const char *s = getenv("SIUSBXP_BOOTLOADER_ID");
     unsigned long id = s && *s ? strtoul(s, NULL, 0) : 2;
     unsigned char add = 0, xor1 = 0, xor2 = 0;
     int valid = 0;
-    load_flash(flash);
+    load_flash();
     frame[0] = 'S';
     memcpy(frame + 1, flash, 16);
     for (int i = 0; i < 16; i++) valid |= flash[i] != 0xFF;

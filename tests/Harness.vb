@@ -110,6 +110,11 @@ Public Module Harness
         Return D.ToArray()
     End Function
 
+    ''' <summary>Bytes as the window shows them: Hex2, joined by spaces.</summary>
+    Public Function HexText(b As IEnumerable(Of Byte)) As String
+        Return String.Join(" ", b.Select(Function(x) Hex2(x)))
+    End Function
+
     Public Function Pattern(n As Integer, seed As Integer) As Byte()
         Return Enumerable.Range(0, n).Select(Function(i) CByte((i * 7 + seed) Mod 251)).ToArray()
     End Function

@@ -14,7 +14,7 @@ Public Class LoadBinTests
         Dim info = Pattern(16, 40)
         Assert.Equal("Load OK", Load(MakeXhy(Pattern(3000, 1), info)))
         Assert.Equal(3000L, Field("downloaded_size"))
-        Assert.Equal(String.Join(" ", info.Select(Function(b) Hex2(b))), Ui(Function() Main.get_file_info_string()))
+        Assert.Equal(HexText(info), Ui(Function() Main.get_file_info_string()))
         Assert.Equal(Pattern(3000, 1), CType(Field("download_image"), Byte()).Take(3000))
     End Sub
 
@@ -60,7 +60,7 @@ Public Class LoadBinTests
             f.Check_Product_Info(A, A.Length)
             Assert.Equal(c.want, Field("x_Bootloader_ID", f))
             Assert.True(CBool(Field("x_App_Valid", f)))
-            Assert.Equal(String.Join(" ", info.Select(Function(b) Hex2(b))), f.get_rom_info_string())
+            Assert.Equal(HexText(info), f.get_rom_info_string())
         Next
 
         ' a wrong check byte: no ID, and rom_info stays as it was

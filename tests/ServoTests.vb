@@ -114,17 +114,13 @@ Public Class ServoTests
         LoadImage(image)
         Check()
         WaitFor("ROM APP OK and MATCHED", Function() Main.lbl_rom_app_ok.Visible AndAlso Main.lbl_rom_app_matched.Visible)
-        Assert.Equal(get_hex(image.Take(16)), Ui(Function() Main.text_rom_app_info.Text))
+        Assert.Equal(HexText(image.Take(16)), Ui(Function() Main.text_rom_app_info.Text))
 
         f(5) = CByte(f(5) Xor 1)
         Flash = f
         Check()
         WaitFor("ROM APP NOT MATCHED", Function() Main.lbl_rom_app_not_mached.Visible AndAlso Not Main.lbl_rom_app_matched.Visible)
     End Sub
-
-    Private Shared Function get_hex(b As IEnumerable(Of Byte)) As String
-        Return String.Join(" ", b.Select(Function(x) Hex2(x)))
-    End Function
 
     <Fact>
     Public Sub Erase_RoundsTheImageUpToWholeKilobytes()
