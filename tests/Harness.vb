@@ -119,16 +119,25 @@ Public Module Harness
         Return Enumerable.Range(0, n).Select(Function(i) CByte((i * 7 + seed) Mod 251)).ToArray()
     End Function
 
-    ''' <summary>Loads an image whose info is its first 16 bytes, as Load Bin does with a file.</summary>
+    ''' <summary>Hands the bytes of a file to open_file_xhy, as Load Bin does, and returns its message.</summary>
+    Public Function Load(D() As Byte) As String
+        Main.BeginInvoke(New Action(Sub() Main.open_file_xhy(D)))
+        Return Answer()
+    End Function
+
+    ''' <summary>Loads an image whose info is its first 16 bytes.</summary>
     Public Sub LoadImage(image() As Byte)
-        Main.BeginInvoke(New Action(Sub() Main.open_file_xhy(MakeXhy(image, image.Take(16).ToArray()))))
-        Assert.Equal("Load OK", Answer())
+        Assert.Equal("Load OK", Load(MakeXhy(image, image.Take(16).ToArray())))
     End Sub
+
+    Public Function Filled(b As Byte) As Byte()
+        Return Enumerable.Repeat(b, 65536).ToArray()
+    End Function
 
     ''' <summary>The servo's flash as the bridge stand-in keeps it, all FF while there is no file.</summary>
     Public Property Flash As Byte()
         Get
-            Return If(File.Exists(FlashFile), File.ReadAllBytes(FlashFile), Enumerable.Repeat(CByte(&HFF), 65536).ToArray())
+            Return If(File.Exists(FlashFile), File.ReadAllBytes(FlashFile), Filled(&HFF))
         End Get
         Set(value As Byte())
             File.WriteAllBytes(FlashFile, value)

@@ -4,11 +4,6 @@ Imports Xunit
 ''' <summary>Load Bin (open_file_xhy), the servo's reply frame (Check_Product_Info) and hex32.</summary>
 Public Class LoadBinTests
 
-    Private Function Load(D() As Byte) As String
-        Main.BeginInvoke(New Action(Sub() Main.open_file_xhy(D)))
-        Return Answer()
-    End Function
-
     <Fact>
     Public Sub LoadBin_SetsTheImageAndItsInfo()
         Dim info = Pattern(16, 40)

@@ -52,10 +52,6 @@ Public Class ServoTests
         WaitFor(start, Function() Main.text_result.Text.StartsWith(start))
     End Sub
 
-    Private Shared Function Filled(b As Byte) As Byte()
-        Return Enumerable.Repeat(b, 65536).ToArray()
-    End Function
-
     Private Shared Sub AssertRange(expected As Byte, from As Integer, count As Integer)
         Dim f = Flash
         Assert.True(f.Skip(from).Take(count).All(Function(x) x = expected), $"flash {from}..{from + count - 1} should be {expected:X2}")
