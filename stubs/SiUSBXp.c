@@ -12,6 +12,9 @@
  *   SIUSBXP_FLASH           the file that holds its 64 KiB flash (default: SiUSBXp_flash.bin
  *                           in TMPDIR or /tmp); all FF while missing
  *   SIUSBXP_BOOTLOADER_ID   the bootloader ID that ":I" reports (default 2)
+ *   SIUSBXP_SERVO=off       no servo on the line: the bytes written reach nothing
+ *   SIUSBXP_BRIDGE=off      the DPC-11 is unplugged: SI_GetNumDevices reports no device
+ * The last two are read on each call, so they take effect while the program runs.
  * An answer arrives once the command's bytes have crossed the line at the baud rate set and
  * the servo's own time has passed. Each command taken is logged on stderr, but for the
  * ":B" that the bootloader only answers, which Send EnterSign repeats without pause.
@@ -44,6 +47,12 @@ static int in_bootloader;
 static unsigned char cmd[7 + FLASH_SIZE];  /* the command being received */
 static unsigned char flash[FLASH_SIZE];    /* as last read from its file */
 static int cmd_len;
+
+static int is_off(const char *name)
+{
+    const char *s = getenv(name);
+    return s && strcmp(s, "off") == 0;
+}
 
 static double now_us(void)
 {
@@ -201,7 +210,7 @@ static void servo_receive(unsigned char b, double t)
 
 int SI_GetNumDevices(int32_t *NumDevices)
 {
-    *NumDevices = 1;
+    *NumDevices = is_off("SIUSBXP_BRIDGE") ? 0 : 1;
     return SI_SUCCESS;
 }
 
@@ -251,10 +260,11 @@ int SI_Write(int32_t cyHandle, const unsigned char *lpBuffer, int32_t dwBytesToW
     pthread_mutex_lock(&lock);
     deliver();
     double t = now_us();
+    int servo = !is_off("SIUSBXP_SERVO");
     if (line_free < t) line_free = t;
     for (int i = 0; i < dwBytesToWrite; i++) {
         line_free += 10e6 / baud;
-        servo_receive(lpBuffer[i], line_free);
+        if (servo) servo_receive(lpBuffer[i], line_free);
     }
     *lpdwBytesWritten = dwBytesToWrite;
     pthread_mutex_unlock(&lock);

@@ -18,9 +18,13 @@ Public Class ServoTests
            End Sub)
         If Not Ui(Function() g_si_open) Then
             Click(Main.btn_open_serial)
-            WaitFor("the open bridge", Function() g_si_open AndAlso Main.lbl_connecting_status.Text = "(Read)" AndAlso Main.lbl_connection_status.Text.StartsWith("DPC-11 Connected"))
+            WaitFor("the open bridge", AddressOf BridgeOpen)
         End If
     End Sub
+
+    Private Function BridgeOpen() As Boolean
+        Return g_si_open AndAlso Main.lbl_connecting_status.Text = "(Read)" AndAlso Main.lbl_connection_status.Text.StartsWith("DPC-11 Connected")
+    End Function
 
     ''' <summary>Verify mode: Enter Bootloader, then Check.</summary>
     Private Sub EnterAndCheck()
@@ -71,7 +75,18 @@ Public Class ServoTests
             Click(Main.btn_close_serial)
             WaitFor("the closed bridge", Function() Not g_si_open)
         End If
-        OpenSerial(False)
+        ' unplugged, the bridge is not opened; the bridge still wanted opens once it is back
+        Environment.SetEnvironmentVariable("SIUSBXP_BRIDGE", "off")
+        Try
+            WaitFor("DPC-11 Disconnected", Function() Main.lbl_connection_status.Text.StartsWith("DPC-11 Disconnected"))
+            Click(Main.btn_open_serial)
+            WaitFor("Open Serial", Function() g_si_want)
+            Threading.Thread.Sleep(500)
+            Assert.False(Ui(Function() g_si_open))
+        Finally
+            Environment.SetEnvironmentVariable("SIUSBXP_BRIDGE", Nothing)
+        End Try
+        WaitFor("the bridge back", AddressOf BridgeOpen)
         Click(Main.btn_close_serial)
         WaitFor("the closed bridge", Function() Not g_si_open AndAlso Main.lbl_connecting_status.Text = "(???)")
     End Sub
@@ -95,6 +110,23 @@ Public Class ServoTests
         Check()
         Assert.Equal("2", Ui(Function() Main.text_checked_bootloader_id.Text))
         WaitFor("Stop Enter disabled", Function() Not Main.btn_stop_enter_bootloader.Enabled AndAlso Not Main.btn_connect_bootloader.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub StopEnter_EndsAnAttemptThatNoServoAnswers()
+        Environment.SetEnvironmentVariable("SIUSBXP_SERVO", "off")
+        Try
+            Enter()
+            Threading.Thread.Sleep(1500)
+            WaitFor("the attempt going on", Function() CBool(Field("f_enter_bootloader", Main)) AndAlso Not Main.btn_connect_bootloader.Enabled AndAlso Main.btn_stop_enter_bootloader.Enabled)
+            Click(Main.btn_stop_enter_bootloader)
+            WaitFor("the attempt ended", Function() Not CBool(Field("f_enter_bootloader", Main)) AndAlso Main.btn_connect_bootloader.Enabled AndAlso Not Main.btn_stop_enter_bootloader.Enabled)
+        Finally
+            Environment.SetEnvironmentVariable("SIUSBXP_SERVO", Nothing)
+        End Try
+        Ui(Sub() Main.txt_status.Text = "")
+        Click(Main.btn_connect_bootloader)
+        WaitFor("the servo found", Function() Main.txt_status.Text.Contains("FOUND") AndAlso CBool(Field("f_bootloader_connected", Main)))
     End Sub
 
     <Fact>
