@@ -10,13 +10,13 @@ Module Module1
     ''' </summary>
     Public Declare Function SI_GetProductString Lib "SiUSBXp.DLL" (ByVal DeviceNum As Integer, ByRef DeviceString As Byte, ByVal Options As Integer) As Integer
     Public Declare Function SI_Open Lib "SiUSBXp.DLL" (ByVal DeviceNum As Integer, ByRef cyHandle As Integer) As Integer
-    Public Declare Function SI_Close Lib "SiUSBXp.DLL" (ByVal cyHandle As Long) As Integer
+    Public Declare Function SI_Close Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer) As Integer
     Public Declare Function SI_SetBaudRate Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer, ByVal dwBaudRate As Integer) As Integer
     ''' <summary>
     ''' Takes no device handle, so the timeouts are not tied to one open device. The only caller
     ''' passes 1000 for both.
     ''' </summary>
-    Public Declare Function SI_SetTimeouts Lib "SiUSBXp.DLL" (ByVal ReadTimeout As Integer, ByVal WriteTimeout As Long) As Integer
+    Public Declare Function SI_SetTimeouts Lib "SiUSBXp.DLL" (ByVal ReadTimeout As Integer, ByVal WriteTimeout As Integer) As Integer
     Public Declare Function SI_Read Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer, ByRef lpBuffer As Byte, ByVal dwBytesToRead As Integer, ByRef lpdwBytesReturned As Integer, ByVal lpOverlapped As Integer) As Integer
     Public Declare Function SI_CheckRXQueue Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer, ByRef NumBytesInQueueAs As Long, ByRef QueueStatus As Integer) As Integer
     ''' <summary>

@@ -1004,8 +1004,8 @@ Public Class frmD840x_Update
                         While True
                             Threading.Thread.Sleep(5)
                             ElapsedTime = ElapsedTime + 5
-                            ' DoEvents lets btnStop_Click run and clear g_run. The only ways out
-                            ' of this loop are the "w" reply and Stop.
+                            ' DoEvents lets btnStop_Click run and clear g_run. The ways out of
+                            ' this loop are the "w" reply, Stop, and no reply within 1000 ms.
                             Application.DoEvents()
                             Dim ret As String
                             ret = read_all("w")
@@ -1014,17 +1014,18 @@ Public Class frmD840x_Update
                                 Exit While
                             End If
                             If ElapsedTime >= 1000 Then
+                                Exit While
                             End If
                             If g_run = False Then Exit While
                         End While
                     End If
-                    ' The position advances even when the block got no reply. After a stop, remain
-                    ' is therefore not 0 and the result is "Fail".
-                    pos = pos + n
-                    remain = remain - n
+                    ' The position advances only when the block got its reply. After a stop or a
+                    ' timeout, remain is therefore not 0 and the result is "Fail".
                     If f_possible = False Then
                         Exit While
                     End If
+                    pos = pos + n
+                    remain = remain - n
                     If g_run = False Then Exit While
 
                 End While
@@ -1133,7 +1134,7 @@ Public Class frmD840x_Update
                         mut = mut * 256
                     Next
 
-                    If (29 + L + 3) = D.Length Then
+                    If (29 + L + 3) = D.Length And L <= len_download_image_max Then
                         ' info is filled before the checksum test. A file that then fails the
                         ' checksum still changes info, while downloaded_size stays 0.
                         For k = 0 To 15
@@ -1165,8 +1166,8 @@ Public Class frmD840x_Update
 
                         If R_chksum Then
 
-                            ' download_image holds len_download_image_max (29696) bytes, so L must
-                            ' not exceed that.
+                            ' download_image holds len_download_image_max (29696) bytes; a longer
+                            ' image was refused above as "File has error".
                             For j = 0 To L - 1
                                 download_image(j) = D(i)
                                 i = i + 1

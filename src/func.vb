@@ -8,7 +8,7 @@ Public Module func
     Public Declare Function GetInputState Lib "user32" () As Integer
 
     ' GetTickCount API Declaration:
-    Public Declare Function GetTickCount Lib "kernel32" () As Long
+    Public Declare Function GetTickCount Lib "kernel32" () As Integer
 
     ''' <summary>
     ''' convert value between 2 value
@@ -269,9 +269,9 @@ LoopA:
     End Sub
 
     Public Function addLastSlash(S As String) As String
-        S.Trim()
-        ' Adds "/" unless S already ends in "/" or "\".
-        If Mid(S, S.Length, 1) = "/" Or Mid(S, S.Length, 1) = "\" Then
+        S = S.Trim()
+        ' Adds "/" unless S already ends in "/" or "\"; an empty S gives "/".
+        If Right(S, 1) = "/" Or Right(S, 1) = "\" Then
         Else
             S = S & "/"
         End If

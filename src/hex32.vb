@@ -94,8 +94,8 @@ Public Class hex32
             Me.Image_End_Address = .Image_End_Address
             Me.Image_Size = .Image_Size
             Dim I As Integer
-            ' Copies only as many bytes as this buffer holds, so both buffers must exist and the
-            ' source must be at least as long.
+            ' This buffer takes the source's size, so the copy holds the whole image.
+            ReDim Me.Image_Buffer(.Image_Buffer.Length - 1)
             For I = 0 To Me.Image_Buffer.Length - 1
                 Me.Image_Buffer(I) = .Image_Buffer(I)
             Next I
@@ -105,8 +105,8 @@ Public Class hex32
             Me.fEncoded = .fEncoded
             Me.start_address = .start_address
             Me.end_address = .end_address
-            ' DataTable.Clone copies the columns only, so this table starts with no rows.
-            Me.T = .T.Clone
+            ' DataTable.Copy takes the rows with the columns, so the copy writes the same records.
+            Me.T = .T.Copy
             data_start_address = .data_start_address
             data_end_address = .data_end_address
         End With
@@ -299,7 +299,7 @@ Public Class hex32
         Dim targetAddress As Long
         Dim dataArray() As Byte
         Dim C As Byte
-        Dim Buf(32) As Byte
+        Dim Buf(258) As Byte
         length = Me.getCount()
         A = 0
         Do While A <= length - 1
@@ -324,8 +324,8 @@ Public Class hex32
                 Buf(2) = B Mod &H100
                 Buf(3) = 0
 
-                ' Buf holds 33 bytes, so a row can carry at most 29 data bytes after the 4 header
-                ' bytes.
+                ' Buf holds the 4 header bytes and up to 255 data bytes, as many as a record's
+                ' length byte allows.
                 For J = 0 To dataArray.Count - 1
                     Buf(4 + J) = dataArray(J)
                 Next J
@@ -362,7 +362,8 @@ Public Class hex32
         Public offsetAddress As Long
         Public targetAddress As Long
         Public dataLength As Byte
-        Public dataArray(MAX_DATA) As Byte
+        ' A record's length byte allows up to 255 data bytes.
+        Public dataArray(255) As Byte
         Public fRun As Boolean = True
 
         Enum eBaseType
@@ -394,7 +395,7 @@ Public Class hex32
             ParseLine = False
             If Mid(buf, 1, 1) = ":" Then
                 a = a + 1
-                Dim dataArray(MAX_DATA) As Byte
+                Dim dataArray(255) As Byte
                 B = "&H" & Mid(buf, CInt(a), 2)
                 Dim dataLength As Byte = CLng(B)
                 a = a + 2
@@ -418,6 +419,13 @@ Public Class hex32
 
                 B = "&H" & Mid(buf, 10 + dataLength * 2, 2)
                 Dim checksum As Byte = CLng(B)
+                ' The record's bytes and its checksum sum to 0 modulo 256; a record that does not
+                ' fails the open.
+                Dim sum As Long = checksum
+                For I = 0 To dataLength + 3
+                    sum = sum + CLng("&H" & Mid(buf, 2 + I * 2, 2))
+                Next I
+                If sum Mod 256 <> 0 Then Throw New InvalidDataException("Checksum error: " & buf)
                 Me.dataLength = 0
                 Select Case recordType
                     Case "00"

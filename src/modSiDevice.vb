@@ -15,8 +15,8 @@ Module modSiDevice
     Private buf4(39) As Byte
 
     ''' <summary>
-    ''' Sets g_si_device_connected and cNumDevices. The product string is read once, from the
-    ''' highest device index, into buf4.
+    ''' Sets g_si_device_connected and cNumDevices. Each device's product string is read into buf4
+    ''' and compared in turn, so cNumDevices is the index of the device whose name matches.
     ''' </summary>
     Public Sub si_check_device_connected()
         Call SI_GetNumDevices(gSTM9_NumDevices)
@@ -24,7 +24,6 @@ Module modSiDevice
         Dim lid As Integer = 0
         Call SI_GetDLLVersion(hid, lid)
         g_si_dll_version_string = Hex$(hid) + "," + Hex$(lid)
-        Call SI_GetProductString(gSTM9_NumDevices - 1, buf4(0), 0)
         g_si_device_connected = False
         If gSTM9_NumDevices > 0 Then
             Dim dev As Integer
@@ -32,6 +31,8 @@ Module modSiDevice
             Dim S As String = ""
             S = ""
             For dev = 0 To gSTM9_NumDevices - 1
+                Call SI_GetProductString(dev, buf4(0), 0)
+                S = ""
                 i = 0
                 Do
                     ' The name is compared after every appended byte, so it matches even when buf4

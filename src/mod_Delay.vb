@@ -3,8 +3,8 @@ Option Explicit On
 Module mod_Delay
 
     ''' <summary>
-    ''' Busy-waits until 10*us Stopwatch ticks have passed. That equals us microseconds only when
-    ''' Stopwatch.Frequency is 10 MHz.
+    ''' Busy-waits until us microseconds have passed, counted in 100 ns TimeSpan ticks, 10 to the
+    ''' microsecond.
     ''' </summary>
     Public Sub delay_usec(us As Integer)
         Dim Elapsed As Integer = 0
@@ -14,7 +14,7 @@ Module mod_Delay
         ss.Start()
 
         Do
-        Loop Until ss.ElapsedTicks >= 10 * us1
+        Loop Until ss.Elapsed.Ticks >= 10 * us1
         ss.Stop()
     End Sub
 

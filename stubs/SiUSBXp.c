@@ -14,7 +14,9 @@
  *   SIUSBXP_BOOTLOADER_ID   the bootloader ID that ":I" reports (default 2)
  *   SIUSBXP_SERVO=off       no servo on the line: the bytes written reach nothing
  *   SIUSBXP_BRIDGE=off      the DPC-11 is unplugged: SI_GetNumDevices reports no device
- * The last two are read on each call, so they take effect while the program runs.
+ *   SIUSBXP_DEVICES         how many bridges are attached (default 1); the DPC-11 is the last,
+ *                           the others have another product string and no servo behind them
+ * The last three are read on each call, so they take effect while the program runs.
  * An answer arrives once the command's bytes have crossed the line at the baud rate set and
  * the servo's own time has passed. Each command taken is logged on stderr, but for the
  * ":B" that the bootloader only answers, which Send EnterSign repeats without pause.
@@ -33,6 +35,7 @@
 #define PENDING_SIZE 8192
 
 static const char product[] = "valdania_bl_servo_interface_model_#_001";
+static const char other_product[] = "other_usb_bridge";
 
 static pthread_mutex_t lock = PTHREAD_MUTEX_INITIALIZER;
 static int baud = 115200;
@@ -52,6 +55,13 @@ static int is_off(const char *name)
 {
     const char *s = getenv(name);
     return s && strcmp(s, "off") == 0;
+}
+
+/* How many bridges are attached; the DPC-11 is the last, its handle the count. */
+static int devices(void)
+{
+    const char *s = getenv("SIUSBXP_DEVICES");
+    return is_off("SIUSBXP_BRIDGE") ? 0 : s && *s ? atoi(s) : 1;
 }
 
 static double now_us(void)
@@ -210,25 +220,26 @@ static void servo_receive(unsigned char b, double t)
 
 int SI_GetNumDevices(int32_t *NumDevices)
 {
-    *NumDevices = is_off("SIUSBXP_BRIDGE") ? 0 : 1;
+    *NumDevices = devices();
     return SI_SUCCESS;
 }
 
 int SI_GetProductString(int32_t DeviceNum, char *DeviceString, int32_t Options)
 {
-    if (DeviceNum != 0) return SI_DEVICE_NOT_FOUND;
-    memcpy(DeviceString, product, sizeof product);
+    if (DeviceNum < 0 || DeviceNum >= devices()) return SI_DEVICE_NOT_FOUND;
+    if (DeviceNum == devices() - 1) memcpy(DeviceString, product, sizeof product);
+    else memcpy(DeviceString, other_product, sizeof other_product);
     return SI_SUCCESS;
 }
 
 int SI_Open(int32_t DeviceNum, int32_t *cyHandle)
 {
-    if (DeviceNum != 0) return SI_DEVICE_NOT_FOUND;
-    *cyHandle = 1;
+    if (DeviceNum < 0 || DeviceNum >= devices()) return SI_DEVICE_NOT_FOUND;
+    *cyHandle = DeviceNum + 1;
     return SI_SUCCESS;
 }
 
-int SI_Close(int64_t cyHandle) { return SI_SUCCESS; }
+int SI_Close(int32_t cyHandle) { return SI_SUCCESS; }
 
 int SI_SetBaudRate(int32_t cyHandle, int32_t dwBaudRate)
 {
@@ -238,7 +249,7 @@ int SI_SetBaudRate(int32_t cyHandle, int32_t dwBaudRate)
     return SI_SUCCESS;
 }
 
-int SI_SetTimeouts(int32_t ReadTimeout, int64_t WriteTimeout) { return SI_SUCCESS; }
+int SI_SetTimeouts(int32_t ReadTimeout, int32_t WriteTimeout) { return SI_SUCCESS; }
 
 int SI_SetFlowControl(int32_t cyHandle, int32_t bCTS_MaskCode, int32_t bRTS_MaskCode,
                       int32_t bDTR_MaskCode, int32_t bDSRMaskCode, int32_t bDCD_MaskCode,
@@ -260,7 +271,7 @@ int SI_Write(int32_t cyHandle, const unsigned char *lpBuffer, int32_t dwBytesToW
     pthread_mutex_lock(&lock);
     deliver();
     double t = now_us();
-    int servo = !is_off("SIUSBXP_SERVO");
+    int servo = !is_off("SIUSBXP_SERVO") && cyHandle == devices();
     if (line_free < t) line_free = t;
     for (int i = 0; i < dwBytesToWrite; i++) {
         line_free += 10e6 / baud;

@@ -70,32 +70,42 @@ Public Class LoadBinTests
     <Fact>
     Public Sub Hex32_ReadsInsideTheWindow_AndWritesTheRecordsBack()
         Dim file = Path.Combine(Folder, "in.hex")
+        Dim record32 = ":20002000" & New String("1"c, 64) & "A0"
         IO.File.WriteAllText(file, String.Join(vbLf,
             ":020000040800F2",
             ":0400000001020304F2",
             ":02001000AABB89",
+            record32,
             ":02100000CCDD45",
             ":00000001FF"))
         Dim h As New hex32
         h.SetImageBuffer(&H8000000, &H800FFFF)
         h.SetReadAddress(&H8000000, &H8000FFF)
         Assert.True(h.Open(file))
-        Assert.Equal(2L, h.getCount())
+        Assert.Equal(3L, h.getCount())
         Assert.Equal("01 02 03 04 FF", h.get_hex_string(0, 5))
         Assert.Equal("AA bb", h.get_hex_string(&H10, 2))
+        Assert.Equal("11 11 FF", h.get_hex_string(&H3E, 3))
         Assert.Equal(&HFF, h.getImageByte(&H8001000))
 
+        ' the records are written from a copy
+        Dim copy As New hex32
+        copy.Copy(h)
         Dim W = ""
         Dim address As Long
         Dim out = Path.Combine(Folder, "out.hex")
-        h.WriteHexBegin(address)
-        h.WriteHexLoop(W, address)
-        h.WriteHexDone(W, out)
-        Assert.Equal({":020000040800F2", ":0400000001020304F2", ":02001000AAbb89", ":00000001FF"}, IO.File.ReadAllLines(out))
+        copy.WriteHexBegin(address)
+        copy.WriteHexLoop(W, address)
+        copy.WriteHexDone(W, out)
+        Assert.Equal({":020000040800F2", ":0400000001020304F2", ":02001000AAbb89", record32, ":00000001FF"}, IO.File.ReadAllLines(out))
 
         Dim back As New hex32
         back.SetImageBuffer(&H8000000, &H800FFFF)
         Assert.True(back.Open(out))
         Assert.Equal(h.Image_Buffer, back.Image_Buffer)
+
+        ' a record whose checksum does not match fails the open
+        IO.File.WriteAllText(file, ":0400000001020304F3")
+        Assert.False(back.Open(file))
     End Sub
 End Class

@@ -37,6 +37,7 @@ Public Class ModuleTests
         Assert.Equal("0.0", makeValueInFormat("abc", "0.0"))
         Assert.Equal("a/", addLastSlash("a"))
         Assert.Equal("a\", addLastSlash("a\"))
+        Assert.Equal("/", addLastSlash(""))
         Assert.Equal("900150983cd24fb0d6963f7d28e17f72", md5string("abc"))
         Assert.Equal("0000 41 7E A." & vbCrLf, Dump({&H41, &H7E}, 0, 2))
         Update_Reg_Size(8)

@@ -83,12 +83,18 @@ Public Class ServoTests
             WaitFor("Open Serial", Function() g_si_want)
             Threading.Thread.Sleep(500)
             Assert.False(Ui(Function() g_si_open))
+            ' back as the last of two bridges: the one opened is the DPC-11, and its servo answers
+            Environment.SetEnvironmentVariable("SIUSBXP_DEVICES", "2")
+            Environment.SetEnvironmentVariable("SIUSBXP_BRIDGE", Nothing)
+            WaitFor("the bridge back", AddressOf BridgeOpen)
+            Enter()
+            WaitFor("the servo found", Function() CBool(Field("f_bootloader_connected", Main)))
+            Click(Main.btn_close_serial)
+            WaitFor("the closed bridge", Function() Not g_si_open AndAlso Main.lbl_connecting_status.Text = "(???)")
         Finally
             Environment.SetEnvironmentVariable("SIUSBXP_BRIDGE", Nothing)
+            Environment.SetEnvironmentVariable("SIUSBXP_DEVICES", Nothing)
         End Try
-        WaitFor("the bridge back", AddressOf BridgeOpen)
-        Click(Main.btn_close_serial)
-        WaitFor("the closed bridge", Function() Not g_si_open AndAlso Main.lbl_connecting_status.Text = "(???)")
     End Sub
 
     <Fact>
@@ -195,6 +201,19 @@ Public Class ServoTests
         Assert.Equal(image, Flash.Take(3000).ToArray())
         AssertRange(&HFF, 3000, 72)
         WaitFor("the automatic Check", Function() Main.lbl_rom_app_ok.Visible AndAlso Main.lbl_rom_app_matched.Visible)
+
+        ' multi-target mode, where Stop stays disabled: a block that no servo answers ends the download
+        Environment.SetEnvironmentVariable("SIUSBXP_SERVO", "off")
+        Try
+            Ui(Sub()
+                   Main.chk_verify.Checked = False
+                   Main.chk_auto_erase.Checked = False
+               End Sub)
+            Run(Main.btn_download)
+            WaitResult("Send in ")
+        Finally
+            Environment.SetEnvironmentVariable("SIUSBXP_SERVO", Nothing)
+        End Try
     End Sub
 
     <Fact>
