@@ -1,7 +1,7 @@
 /*
  * Stand-in for SiUSBXp.DLL, the DPC-11 USB bridge, and for the servo behind it, on machines
  * other than Windows. src/App.config maps "SiUSBXp.DLL" to this library with os="!windows".
- * Only the calls the program makes, with the sizes of Module1's declares (Integer 32 bits,
+ * Only the calls the program makes, with the sizes of modSiUSBXp's declares (Integer 32 bits,
  * Long 64 bits, ByRef a pointer).
  *
  * The servo starts in its application, where it takes only ":B". ":B" puts it in its bootloader

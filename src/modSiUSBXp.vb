@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Declarations for the Silicon Labs USBXpress DLL. Each call returns a status code.
 ''' </summary>
-Module Module1
+Module modSiUSBXp
 
     Public Declare Function SI_GetNumDevices Lib "SiUSBXp.DLL" (ByRef NumDevices As Integer) As Integer
     ''' <summary>
@@ -18,14 +18,14 @@ Module Module1
     ''' </summary>
     Public Declare Function SI_SetTimeouts Lib "SiUSBXp.DLL" (ByVal ReadTimeout As Integer, ByVal WriteTimeout As Integer) As Integer
     Public Declare Function SI_Read Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer, ByRef lpBuffer As Byte, ByVal dwBytesToRead As Integer, ByRef lpdwBytesReturned As Integer, ByVal lpOverlapped As Integer) As Integer
-    Public Declare Function SI_CheckRXQueue Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer, ByRef NumBytesInQueueAs As Long, ByRef QueueStatus As Integer) As Integer
+    Public Declare Function SI_CheckRXQueue Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer, ByRef NumBytesInQueue As Long, ByRef QueueStatus As Integer) As Integer
     ''' <summary>
     ''' Mask codes are given per line in the order CTS, RTS, DTR, DSR, DCD, then XON/XOFF. The
     ''' read/write switches in modSTM9 change only the DTR code.
     ''' </summary>
     Public Declare Function SI_SetFlowControl Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer, ByVal bCTS_MaskCode As Integer, ByVal bRTS_MaskCode As Integer, ByVal bDTR_MaskCode As Integer, ByVal bDSRMaskCode As Integer, ByVal bDCD_MaskCode As Integer, ByVal bFlowXonXoff As Integer) As Integer
     Public Declare Function SI_Write Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer, ByRef lpBuffer As Byte, ByVal dwBytesToWrite As Integer, ByRef lpdwBytesWritten As Integer, ByVal lpOverlapped As Integer) As Integer
-    Public Declare Function SI_SetBreak Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer, ByVal wBreakStater As Integer) As Integer
+    Public Declare Function SI_SetBreak Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer, ByVal wBreakState As Integer) As Integer
     Public Declare Function SI_FlushBuffers Lib "SiUSBXp.DLL" (ByVal cyHandle As Integer, ByVal FlushTransmit As Byte, ByVal FlushReceive As Byte) As Integer
     Public Declare Function SI_GetDLLVersion Lib "SiUSBXp.DLL" (ByRef highVersion As Integer, ByRef lowVersion As Integer) As Integer
 
