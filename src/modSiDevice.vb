@@ -2,7 +2,7 @@ Option Explicit On
 
 Module modSiDevice
 
-    Private cNumDevices As Integer = 0
+    Private si_device_index As Integer = 0
 
     Public g_si_device_connected As Boolean = False
     Public g_si_want As Boolean = False
@@ -12,34 +12,34 @@ Module modSiDevice
     Private g_si_dll_version_string As String = "?"
     Public g_read_locks As Boolean = False
 
-    Private buf4(39) As Byte
+    Private buf_product_string(39) As Byte
 
     ''' <summary>
-    ''' Sets g_si_device_connected and cNumDevices. Each device's product string is read into buf4
-    ''' and compared in turn, so cNumDevices is the index of the device whose name matches.
+    ''' Sets g_si_device_connected and si_device_index. Each device's product string is read into
+    ''' buf_product_string and compared in turn, so si_device_index is the index of the device whose
+    ''' name matches.
     ''' </summary>
     Public Sub si_check_device_connected()
         Call SI_GetNumDevices(gSTM9_NumDevices)
-        Dim hid As Integer = 0
-        Dim lid As Integer = 0
-        Call SI_GetDLLVersion(hid, lid)
-        g_si_dll_version_string = Hex$(hid) + "," + Hex$(lid)
+        Dim highVersion As Integer = 0
+        Dim lowVersion As Integer = 0
+        Call SI_GetDLLVersion(highVersion, lowVersion)
+        g_si_dll_version_string = Hex$(highVersion) + "," + Hex$(lowVersion)
         g_si_device_connected = False
         If gSTM9_NumDevices > 0 Then
             Dim dev As Integer
             Dim i As Integer
             Dim S As String = ""
-            S = ""
             For dev = 0 To gSTM9_NumDevices - 1
-                Call SI_GetProductString(dev, buf4(0), 0)
+                Call SI_GetProductString(dev, buf_product_string(0), 0)
                 S = ""
                 i = 0
                 Do
-                    ' The name is compared after every appended byte, so it matches even when buf4
-                    ' holds more bytes after the name.
-                    S += Chr(buf4(i))
+                    ' The name is compared after every appended byte, so it matches even when
+                    ' buf_product_string holds more bytes after the name.
+                    S += Chr(buf_product_string(i))
                     If "valdania_bl_servo_interface_model_#_001" = S Then
-                        cNumDevices = dev
+                        si_device_index = dev
                         g_si_device_connected = True
                     End If
                     i += 1
@@ -77,7 +77,7 @@ Module modSiDevice
         End If
 
         If f_open Then
-            Call SI_Open(cNumDevices, gSTM9_Handle)
+            Call SI_Open(si_device_index, gSTM9_Handle)
             Call SI_SetBaudRate(gSTM9_Handle, gSTM9_serial_speed)
             Call SI_SetTimeouts(1000, 1000)
             g_si_open = True

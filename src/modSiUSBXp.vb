@@ -6,7 +6,7 @@ Module modSiUSBXp
     Public Declare Function SI_GetNumDevices Lib "SiUSBXp.DLL" (ByRef NumDevices As Integer) As Integer
     ''' <summary>
     ''' A buffer is passed as a ByRef first element. Callers pass element 0 of an array big enough
-    ''' for the transfer, as buf4(0) and A(0) do.
+    ''' for the transfer, as buf_product_string(0) and A(0) do.
     ''' </summary>
     Public Declare Function SI_GetProductString Lib "SiUSBXp.DLL" (ByVal DeviceNum As Integer, ByRef DeviceString As Byte, ByVal Options As Integer) As Integer
     Public Declare Function SI_Open Lib "SiUSBXp.DLL" (ByVal DeviceNum As Integer, ByRef cyHandle As Integer) As Integer
