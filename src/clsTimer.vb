@@ -16,7 +16,7 @@ Public Class clsTimer
         While sw.ElapsedTicks < us
         End While
     End Sub
-    Public Function [get_calibration]() As Double 'ticks per us
+    Public Function get_calibration() As Double 'ticks per us
         ' Needs at least 1 ms elapsed, or the divisor is zero.
         Return sw.ElapsedTicks / (sw.ElapsedMilliseconds * 1000)
     End Function

@@ -504,11 +504,8 @@ Public Class frmD840x_Update
                     Next
                 Next
 
-                Dim fError As Boolean
-
-                fError = False
-                Dim C_Elapsed As ClsTimer
-                C_Elapsed = New ClsTimer
+                Dim C_Elapsed As clsTimer
+                C_Elapsed = New clsTimer
                 C_Elapsed.StartTimer()
                 Dim usec_next As ULong
 
@@ -546,10 +543,8 @@ Public Class frmD840x_Update
                 ' SyncLock is reentrant for the same thread, so callers that already hold
                 ' lock_recv do not block here.
                 SyncLock lock_recv
-                    Dim fError As Boolean
-                    fError = False
-                    Dim C_Elapsed As ClsTimer
-                    C_Elapsed = New ClsTimer
+                    Dim C_Elapsed As clsTimer
+                    C_Elapsed = New clsTimer
                     C_Elapsed.StartTimer()
                     Dim usec_next As ULong
                     Send_Array(buf)
@@ -590,10 +585,8 @@ Public Class frmD840x_Update
             Next
             If buf.Length > 0 Then
                 SyncLock lock_recv
-                    Dim fError As Boolean
-                    fError = False
-                    Dim C_Elapsed As ClsTimer
-                    C_Elapsed = New ClsTimer
+                    Dim C_Elapsed As clsTimer
+                    C_Elapsed = New clsTimer
                     C_Elapsed.StartTimer()
                     Dim usec_next As ULong
                     Send_Array(buf)

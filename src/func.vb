@@ -89,8 +89,7 @@ Public Module func
     End Function
 
     Public Function getSerialPort(i As Long) As String
-        Dim s As String = "COM" & i
-        Return s
+        Return "COM" & i
     End Function
 
     Public Sub ClearArray(ByRef A() As Byte)
@@ -149,7 +148,7 @@ fError:
             M = Mid(S, I + 1, 1)
             J = ValHex1(M)
             If J >= 0 Then
-                R = R * 16 + CInt(J)
+                R = R * 16 + J
             Else
                 Return -1
             End If

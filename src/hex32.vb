@@ -226,7 +226,7 @@ Public Class hex32
         End If
         MD5 = ""
         For Each B As Byte In S2
-            MD5 = MD5 & (B).ToString("x2")
+            MD5 = MD5 & B.ToString("x2")
         Next B
         AddLine(0, S, S, S2.Length, S2)
         AddLine(0, S + md5size, S + md5size, Info.Length, Info)
@@ -449,7 +449,7 @@ Public Class hex32
                                 ' &H1234 give &H08001234.
                                 Me.targetAddress = Me.baseAddress * &H10000 + offsetAddress
                             Case eBaseType._StartLinear
-                                Me.targetAddress = Me.baseAddress * 1 + offsetAddress
+                                Me.targetAddress = Me.baseAddress + offsetAddress
                         End Select
                         ParseLine = True
                     Case "01"

@@ -23,8 +23,7 @@ Public Module modIni
     ''' Every setting lives in st32_config.ini in the user's Documents folder.
     ''' </summary>
     Public Function get_ini_file_path() As String
-        Dim S As String = My.Computer.FileSystem.SpecialDirectories.MyDocuments + "/st32_config.ini"
-        Return S
+        Return My.Computer.FileSystem.SpecialDirectories.MyDocuments + "/st32_config.ini"
     End Function
 
     ''' <summary>

@@ -7,14 +7,11 @@ Module mod_Delay
     ''' microsecond.
     ''' </summary>
     Public Sub delay_usec(us As Integer)
-        Dim Elapsed As Integer = 0
-        Dim us1 As Integer
         Dim ss As New Stopwatch
-        us1 = us
         ss.Start()
 
         Do
-        Loop Until ss.Elapsed.Ticks >= 10 * us1
+        Loop Until ss.Elapsed.Ticks >= 10 * us
         ss.Stop()
     End Sub
 
