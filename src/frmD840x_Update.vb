@@ -51,7 +51,7 @@ Public Class frmD840x_Update
     Dim g_App_Valid As Boolean = False
     Dim g_Bootloader_ID As UInteger = 0
     Dim g_info_matched As Boolean = False
-    Dim rom_info(15) As Byte
+    Dim rom_info(len_info - 1) As Byte
     Dim g_rom_app_checked As Boolean = False
     Dim g_run As Boolean = False
     Dim g_erase_step As Integer = 0
@@ -609,7 +609,7 @@ Public Class frmD840x_Update
         Dim S As String
         S = ""
 
-        For i = 0 To 15
+        For i = 0 To len_info - 1
             If i <> 0 Then S = S & " "
             S = S & Hex2(rom_info(i))
         Next
@@ -627,7 +627,7 @@ Public Class frmD840x_Update
         Dim R As Boolean
         R = True
 
-        For i = 0 To 15
+        For i = 0 To len_info - 1
             If rom_info(i) <> info(i) Then
                 R = False
                 Exit For
@@ -685,20 +685,20 @@ Public Class frmD840x_Update
 
                             If (iE - i - 1) = 22 Then
                                 R = True
-                                x_App_Valid = A(i + 16 + 1) = 1
+                                x_App_Valid = A(i + len_info + 1) = 1
                                 ' The ID is little endian. For example, bytes 0E 00 01 give 0x0E +
                                 ' 0x00*256 + 0x01*65536 = 65550 (&H1000E).
-                                x_Bootloader_ID = A(i + 16 + 1 + 1) + A(i + 16 + 1 + 2) * 256
+                                x_Bootloader_ID = A(i + len_info + 1 + 1) + A(i + len_info + 1 + 2) * 256
                             End If
 
                             If (iE - i - 1) = 23 Then
                                 R = True
-                                x_App_Valid = A(i + 16 + 1) = 1
-                                x_Bootloader_ID = A(i + 16 + 1 + 1) + A(i + 16 + 1 + 2) * 256 + A(i + 16 + 1 + 3) * 256 * 256
+                                x_App_Valid = A(i + len_info + 1) = 1
+                                x_Bootloader_ID = A(i + len_info + 1 + 1) + A(i + len_info + 1 + 2) * 256 + A(i + len_info + 1 + 3) * 256 * 256
                             End If
                             If R Then
                                 Dim j2 As Integer
-                                For j2 = 0 To 15
+                                For j2 = 0 To len_info - 1
                                     rom_info(j2) = A(i + 1 + j2)
                                 Next
 
@@ -721,11 +721,11 @@ Public Class frmD840x_Update
                         Next
 
                         If c.x_add = A(iE - 2) And c.x_xor1 = A(iE - 1) Then
-                            x_App_Valid = A(i + 16 + 1) = 1
-                            x_Bootloader_ID = A(i + 16 + 1 + 1) + A(i + 16 + 1 + 2) * 256 + A(i + 16 + 1 + 3) * 256 * 256 + A(i + 16 + 1 + 4) * 256 * 256 * 256
+                            x_App_Valid = A(i + len_info + 1) = 1
+                            x_Bootloader_ID = A(i + len_info + 1 + 1) + A(i + len_info + 1 + 2) * 256 + A(i + len_info + 1 + 3) * 256 * 256 + A(i + len_info + 1 + 4) * 256 * 256 * 256
 
                             Dim j2 As Integer
-                            For j2 = 0 To 15
+                            For j2 = 0 To len_info - 1
                                 rom_info(j2) = A(i + 1 + j2)
                             Next
                         End If
@@ -790,8 +790,8 @@ Public Class frmD840x_Update
         usize = downloaded_size
 
         Dim n As Integer
-        n = usize Mod 1024
-        If n > 0 Then usize = usize + (1024 - n)
+        n = usize Mod g_stm9_flash_sector_size
+        If n > 0 Then usize = usize + (g_stm9_flash_sector_size - n)
 
         fBusy = fBusy + 1
         Me.btn_erase.Enabled = False
@@ -1102,7 +1102,7 @@ Public Class frmD840x_Update
             i = 0
 
             file_id = ""
-            For j = 0 To 7
+            For j = 0 To len_file_id - 1
                 file_id = file_id & Chr(D(i))
                 i = i + 1
 
@@ -1118,7 +1118,7 @@ Public Class frmD840x_Update
                     mut = 1
                     L = 0
 
-                    For j = 0 To 3
+                    For j = 0 To len_image_size - 1
                         Dim d2 As ULong
 
                         d2 = D(i)
@@ -1127,10 +1127,10 @@ Public Class frmD840x_Update
                         mut = mut * 256
                     Next
 
-                    If (29 + L + 3) = D.Length And L <= len_download_image_max Then
+                    If (len_file_id + len_enc + len_image_size + len_info + L + len_file_checksum) = D.Length And L <= len_download_image_max Then
                         ' info is filled before the checksum test. A file that then fails the
                         ' checksum still changes info, while downloaded_size stays 0.
-                        For k = 0 To 15
+                        For k = 0 To len_info - 1
                             info(k) = D(i)
                             i = i + 1
 
@@ -1141,14 +1141,14 @@ Public Class frmD840x_Update
                         Dim j As Integer
                         ' The check bytes cover everything except the last three bytes, header
                         ' included.
-                        For j = 0 To D.Length - 3 - 1
+                        For j = 0 To D.Length - len_file_checksum - 1
                             c.Calc(D(j))
                         Next
                         Dim R_chksum As Boolean
 
                         R_chksum = False
-                        For k = 0 To 2
-                            file_checksum(k) = D(D.Length - 3 + k)
+                        For k = 0 To len_file_checksum - 1
+                            file_checksum(k) = D(D.Length - len_file_checksum + k)
 
                         Next
 
@@ -1198,7 +1198,7 @@ Public Class frmD840x_Update
         Dim S As String
         S = ""
 
-        For i = 0 To 15
+        For i = 0 To len_info - 1
             If i <> 0 Then S = S & " "
             S = S & Hex2(info(i))
         Next

@@ -130,9 +130,9 @@ Public Module modSTM9
     Public Function get_serial_time(n As Integer) As ULong
         ''convert no of character into serrial transmission time
         If g_stm9_bootloader Then  '' 1-start , 1-stop , 8-bit
-            Return n * 10.0 * 1000000.0 / gSTM9_serial_speed_bootloader
+            Return n * Serial_Bits_Per_One_Byte * 1000000.0 / gSTM9_serial_speed_bootloader
         End If
-        Return n * 10.0 * 1000000.0 / gSTM9_serial_speed
+        Return n * Serial_Bits_Per_One_Byte * 1000000.0 / gSTM9_serial_speed
     End Function
 
     Public aHex As New hex32
