@@ -947,9 +947,9 @@ Public Class frmD840x_Update
                 Dim remain As Integer
 
                 pos = 0
-                Dim Pos2 As ULong
+                Dim image_pos As ULong
                 remain = downloaded_size
-                Pos2 = 0
+                image_pos = 0
                 Me.prog.Minimum = 0
                 Me.prog.Maximum = remain
                 Me.prog.Visible = True
@@ -979,7 +979,7 @@ Public Class frmD840x_Update
                         SetSerialControlWrite(True)
                     End If
                     Threading.Thread.Sleep(10)
-                    Call Send_Msg_Offset_Bytes_Data(Command_Write, pos, n, download_image, Pos2)
+                    Call Send_Msg_Offset_Bytes_Data(Command_Write, pos, n, download_image, image_pos)
 
                     If b_ForceDelayMode = False Then
                         SetSerialControlToRead(True)

@@ -203,14 +203,14 @@ Public Class hex32
             data_start_address = Read_Start_Address
             data_end_address = Read_End_Address
         End If
-        Dim tmp As Long = end_address - start_address + 1
-        Dim oA As Byte = getAddSum(Image_Buffer, 0, tmp)
-        Dim oX As Byte = getXorSum(Image_Buffer, 0, tmp)
+        Dim dataLength As Long = end_address - start_address + 1
+        Dim oA As Byte = getAddSum(Image_Buffer, 0, dataLength)
+        Dim oX As Byte = getXorSum(Image_Buffer, 0, dataLength)
         ' Bytes 11 to 13 hold the data length little-endian, e.g. 70000 (&H011170) gives &H70,
         ' &H11, &H01. Info needs at least 16 elements.
-        Info(11) = tmp Mod 256
-        Info(12) = (tmp \ 256) Mod 256
-        Info(13) = (tmp \ 65536) Mod 256
+        Info(11) = dataLength Mod 256
+        Info(12) = (dataLength \ 256) Mod 256
+        Info(13) = (dataLength \ 65536) Mod 256
         Info(14) = oA
         Info(15) = oX
         ' The digest covers the image from index 0 up to the trailing digest and Info block, e.g.
